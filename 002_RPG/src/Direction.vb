@@ -1,0 +1,10 @@
+Public Enum Direction
+    ''' <summary>
+    ''' None is first, so an unset Direction variable holds None.
+    ''' </summary>
+    None
+    Right
+    Left
+    Down
+    Up
+End Enum
