@@ -15,6 +15,9 @@ namespace GameLib {
         // サーフェスのサイズ
         Size surfaceSize;
 
+        // サーフェスの画素 (32 ビット ARGB)。このオブジェクトと共に破棄されます。
+        internal Bitmap bitmap;
+
         #region 公開プロパティ
 
         // IsDisposedプロパティ
@@ -37,6 +40,8 @@ namespace GameLib {
                 Marshal.Release(temp);
                 ddSurface = null;
             }
+            if (bitmap != null)
+                bitmap.Dispose();
 
             disposed = true;
         }

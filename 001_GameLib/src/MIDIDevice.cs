@@ -20,6 +20,10 @@ namespace GameLib {
         // External
         // ポートは外部 MIDI ポートです。
         External = 0x01,
+
+        // Renderer
+        // ポートは音を鳴らすことができます。
+        Renderer = 0x10,
     }
 
     public partial class MIDIDevice {

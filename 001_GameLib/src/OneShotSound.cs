@@ -1,4 +1,5 @@
 using System;
+using System.Media;
 
 namespace GameLib {
     // OneShotSoundクラスは、短い効果音を表現するクラスです。
@@ -9,6 +10,24 @@ namespace GameLib {
         /// </summary>
         internal OneShotSound(IntPtr dmSegment, IntPtr dmAudioPath)
             : base(dmSegment, dmAudioPath) {
+        }
+
+        SoundPlayer player;     // 再生する音
+
+        internal OneShotSound(SoundPlayer player)
+            : base(IntPtr.Zero, IntPtr.Zero) {
+            this.player = player;
+        }
+
+        // 再生の終わりを待たずに一度鳴らします。
+        internal void Play() {
+            ThrowIfDisposed();
+            player.Play();
+        }
+
+        protected override void Dispose(bool disposing) {
+            player.Dispose();
+            base.Dispose(disposing);
         }
     };
 }

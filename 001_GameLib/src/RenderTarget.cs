@@ -11,5 +11,20 @@ namespace GameLib {
         internal RenderTarget(IntPtr ddSurface, Size surfaceSize)
             : base(ddSurface, surfaceSize) {
         }
+
+        // GetGraphicsメソッド
+        // このサーフェスに描画する Graphics を取得します。
+        public Graphics GetGraphics() {
+            ThrowIfDisposed();
+            return Graphics.FromImage(bitmap);
+        }
+
+        // ReleaseGraphicsメソッド
+        // GetGraphics で取得した Graphics の描画を反映して解放します。
+        public void ReleaseGraphics(Graphics g) {
+            ThrowIfDisposed();
+            g.Flush();
+            g.Dispose();
+        }
     };
 }

@@ -11,6 +11,7 @@ Public Class Boss
         MyBase.CopyTo(dest)
         With DirectCast(dest, Boss)
             .skinBounds = Me.skinBounds
+            ._bgmName = Me._bgmName
             ' The message lists are cloned so that the copy and the original can gain messages
             ' independently.
             .beginMsgList = DirectCast(Me.beginMsgList.Clone(), ArrayList)

@@ -319,11 +319,14 @@ Public Class Hero
             theWriter.WriteLine(String.Format("LP={0}", _lifePoint))
             theWriter.WriteLine(String.Format("TP={0}", _techPoint))
             ' Weapon is written before Forged and Broken so that LoadData has the weapon
-            ' before setting them.
-            theWriter.WriteLine(String.Format("Weapon={0}", _weapon.Tag))
-            theWriter.WriteLine(String.Format("Forged={0}", _weapon.Forged))
-            theWriter.WriteLine(String.Format("Broken={0}", _weapon.Broken))
-            theWriter.WriteLine(String.Format("Guard={0}", _guard.Tag))
+            ' before setting them. A missing weapon or guard writes no line, and LoadData
+            ' leaves it Nothing.
+            If _weapon IsNot Nothing Then
+                theWriter.WriteLine(String.Format("Weapon={0}", _weapon.Tag))
+                theWriter.WriteLine(String.Format("Forged={0}", _weapon.Forged))
+                theWriter.WriteLine(String.Format("Broken={0}", _weapon.Broken))
+            End If
+            If _guard IsNot Nothing Then theWriter.WriteLine(String.Format("Guard={0}", _guard.Tag))
             Dim theItem As Item
             For Each theItem In _tools
                 theWriter.WriteLine(String.Format("Tools={0}", theItem.Tag))

@@ -356,7 +356,7 @@ Public NotInheritable Class Instances
     End Sub
 
     Public Function DoFight(ByVal bossName As String) As Boolean
-        Return DoFight(CType(_bosses(bossName), Boss))
+        Return DoFight(CType(_bosses(bossName), Boss).Clone())
     End Function
 
     ''' <summary>
