@@ -79,9 +79,8 @@ Partial Class LevelUp
       '
       'LevelUp
       '
-      Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
       Me.BackColor = System.Drawing.Color.Black
-      Me.ClientSize = New System.Drawing.Size(288, 216)
+      Me.ClientSize = New System.Drawing.Size(288, 240)
       Me.ControlBox = False
       Me.Controls.Add(Me.raiseQuickness)
       Me.Controls.Add(Me.raiseStrength)
