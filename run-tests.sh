@@ -2,6 +2,8 @@
 # Builds GameLib, the game and both test projects, then runs every test under Mono inside Xvfb.
 set -euo pipefail
 cd "$(dirname "$0")"
+# No sound card here: ALSA plays the fights' sound effects into its null plugin (stubs/asound.conf).
+export ALSA_CONFIG_PATH="$PWD/stubs/asound.conf"
 dotnet build tests/GameLib.Tests/GameLib.Tests.csproj
 dotnet build tests/RPG.Tests/RPG.Tests.vbproj
 packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
