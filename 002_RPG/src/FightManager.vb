@@ -177,6 +177,7 @@ Public Class FightManager
         Current.Renderer.RemoveRenderer(Me)
         smallFont.Dispose()
         mediumFont.Dispose()
+        largeFont.Dispose()
     End Sub
 
     ''' <summary>
@@ -666,8 +667,8 @@ Public Class FightManager
 
         Private Sub KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
             ' Letters match because Keys values for A to Z equal the upper-case character codes. A
-            ' wrong key is ignored, not penalised.
-            If AscW(Char.ToUpper(Me.spell(Me.index))) = e.KeyCode Then
+            ' wrong key, or any key after the last letter, is ignored, not penalised.
+            If Me.index < Me.spell.Length AndAlso AscW(Char.ToUpper(Me.spell(Me.index))) = e.KeyCode Then
                 Current.Audio.Play(SoundEffect.Shot)
                 Me.index += 1
                 Current.Fight.BigMsg = Me.spell.Substring(0, Me.index)

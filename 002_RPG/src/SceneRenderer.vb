@@ -143,8 +143,8 @@ Public NotInheritable Class SceneRenderer
         Dim dh As Integer = bounds.Height Mod 32
         Dim x As Integer, y As Integer, w As Integer, h As Integer
         Me.graphicsDev.BeginScene()
-        For y = bounds.Top To bounds.Bottom - 1 Step 32
-            For x = bounds.Left To bounds.Right - 1 Step 32
+        For y = bounds.Top To bounds.Bottom - dh - 1 Step 32
+            For x = bounds.Left To bounds.Right - dw - 1 Step 32
                 ' Tiles that miss the 640x480 work buffer are skipped rather than sent to the
                 ' device.
                 If screen.IntersectsWith(dest) Then
@@ -172,7 +172,7 @@ Public NotInheritable Class SceneRenderer
         If dh Then
             src.Height = dh
             dest.Height = dh
-            For x = bounds.Left To bounds.Right - 1 Step 32
+            For x = bounds.Left To bounds.Right - dw - 1 Step 32
                 If screen.IntersectsWith(dest) Then
                     Me.graphicsDev.Render(dest, src)
                 End If

@@ -79,8 +79,10 @@ Public Class Action
 			name = found.Groups(1).Value.Trim
 			commandLine = found.Groups(2).Value.Trim
 		Else
-			' With no whitespace after the name, the rest of the line is taken as the name.
+			' With no whitespace after the name, the rest of the line is taken as the name,
+			' and no parameters remain.
 			name = commandLine
+			commandLine = ""
 		End If
 
 		' パラメタの処理

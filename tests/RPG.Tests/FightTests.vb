@@ -61,6 +61,12 @@ Public Class FightTests
         Game.Play(False,
             Function()
                 With Instances.Current
+                    ' The last letter comes twice, as a key held down repeats it, before the typing
+                    ' loop looks again.
+                    Dim repeated As Boolean = False
+                    AddHandler .Form.KeyDown, Sub(sender, e)
+                                                  If e.KeyCode = Keys.H AndAlso Not repeated Then repeated = True : Game.Post(Keys.H)
+                                              End Sub
                     .Hero.Weapon = CType(.GetItem("Sword").Clone(), Weapon)
                     .Hero.Tools.Add(.GetItem("Bomb"))
                     .DoFight("Golem")

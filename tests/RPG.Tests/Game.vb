@@ -102,12 +102,25 @@ Friend Module Game
             LastEnemy = current.Fight.Enemy
             FightStarts.Add(current.Fight.Enemy.LP & " " & current.Audio.CurrentMusicName)
         End If
-        If current.Fight.BigMsg <> "" AndAlso Presses.Count > 0 Then
-            ' Posted, so that the key arrives from the message loop as a real one does.
-            Dim press As New KeyEventArgs(Presses.Dequeue())
-            current.Form.BeginInvoke(New MethodInvoker(
-                Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(current.Form, New Object() {press})))
-        End If
+        If current.Fight.BigMsg <> "" AndAlso Presses.Count > 0 Then Post(Presses.Dequeue())
+    End Sub
+
+    ''' <summary>
+    ''' Posts a key press to the game window, so that it arrives from the message loop as a real one
+    ''' does. A posted call's exception goes no further, so a handler's is reported as Fire reports
+    ''' a real key's.
+    ''' </summary>
+    Public Sub Post(ByVal key As Keys)
+        Dim form As Form = Instances.Current.Form
+        Dim press As New KeyEventArgs(key)
+        form.BeginInvoke(New MethodInvoker(
+            Sub()
+                Try
+                    GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, New Object() {press})
+                Catch ex As TargetInvocationException
+                    Trace.Fail(ex.InnerException.ToString())
+                End Try
+            End Sub))
     End Sub
 
     ''' <summary>
