@@ -38,26 +38,22 @@ namespace GameLib {
                 // Releases in reverse order of dependency: the device, then Direct3D, then the
                 // primary surface, then DirectDraw last, since the others were obtained through
                 // it.
-                IntPtr temp = new IntPtr(d3dDevice);
-                Marshal.Release(temp);
+                Marshal.Release(new IntPtr(d3dDevice));
                 d3dDevice = null;
             }
 
             if (this.direct3D != null) {
-                IntPtr temp = new IntPtr(direct3D);
-                Marshal.Release(temp);
+                Marshal.Release(new IntPtr(direct3D));
                 direct3D = null;
             }
 
             if (this.primarySurface != null) {
-                IntPtr temp = new IntPtr(primarySurface);
-                Marshal.Release(temp);
+                Marshal.Release(new IntPtr(primarySurface));
                 primarySurface = null;
             }
 
             if (this.directDraw != null) {
-                IntPtr temp = new IntPtr(directDraw);
-                Marshal.Release(temp);
+                Marshal.Release(new IntPtr(directDraw));
                 directDraw = null;
             }
 

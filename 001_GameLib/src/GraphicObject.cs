@@ -36,8 +36,7 @@ namespace GameLib {
             if (this.ddSurface != null) {
                 // Releases the one COM reference this object holds on the surface; nulling the
                 // pointer afterwards keeps a second Dispose call from releasing it twice.
-                IntPtr temp = new IntPtr(ddSurface);
-                Marshal.Release(temp);
+                Marshal.Release(new IntPtr(ddSurface));
                 ddSurface = null;
             }
             if (bitmap != null)

@@ -8,23 +8,23 @@ using System.Security;
 /// Unmanaged entry points. GetAsyncKeyState reports the key as held down when the high bit 0x8000
 /// of its result is set.
 /// </summary>
-static class Module {
+static class NativeMethods {
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern unsafe int CoCreateInstance(_GUID* p0, IUnknown* p1, uint p2, _GUID* p3, void** p4);
+    public static extern unsafe int CoCreateInstance(_GUID* rclsid, IUnknown* pUnkOuter, uint dwClsContext, _GUID* riid, void** ppv);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern unsafe int DirectDrawCreateEx(_GUID* p0, void** p1, _GUID* p2, IUnknown* p3);
+    public static extern unsafe int DirectDrawCreateEx(_GUID* lpGuid, void** lplpDD, _GUID* iid, IUnknown* pUnkOuter);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern unsafe void* memset(void* p0, int p1, uint p2);
+    public static extern unsafe void* memset(void* dest, int c, uint count);
 
     [DllImport("user32.dll")]
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern short GetAsyncKeyState(int p0);
+    public static extern short GetAsyncKeyState(int vKey);
 }
 
 namespace GameLib {
@@ -57,7 +57,7 @@ namespace GameLib {
             // as up, and its stored state is cleared so the next press counts as new.
             if (target != null
                 && target == Form.ActiveForm         // 入力対象ウィンドウがアクティブな場合のみ
-                && (Module.GetAsyncKeyState((int)key) & 0x8000) != 0
+                && (NativeMethods.GetAsyncKeyState((int)key) & 0x8000) != 0
             ) {
                 // With newly set, a key already seen down on the last call returns false; it
                 // returns true again only after a call that sees it up.
