@@ -88,7 +88,7 @@ Public Class Area
     ''' Check whether any actor is blocking something or not.
     ''' </summary>
     ''' <returns>True when there is any actor doing something; Otherwise, false.</returns>
-    Public Function IsAnyoneBusy() As [Boolean]
+    Public Function IsAnyoneBusy() As Boolean
         For Each eachActor As Actor In Me.actors
             If eachActor.IsInterrupting() Then
                 Return True
@@ -122,15 +122,14 @@ Public Class Area
         ' partly overlaps blocks when its number is &H80 or more; otherwise the scan goes on
         ' to earlier chips.
         For i As Integer = data.Length - 1 To 0 Step -1
-            Dim n As Integer = i
-            If data(n).Bounds.IntersectsWith(bounds) Then
-                If data(n).Bounds.Contains(bounds) Then
-                    If data(n).ChipNumber >= &H80 Then
+            If data(i).Bounds.IntersectsWith(bounds) Then
+                If data(i).Bounds.Contains(bounds) Then
+                    If data(i).ChipNumber >= &H80 Then
                         Return False
                     Else
                         Return True
                     End If
-                ElseIf data(n).ChipNumber >= &H80 Then
+                ElseIf data(i).ChipNumber >= &H80 Then
                     Return False
                 End If
             End If

@@ -123,7 +123,7 @@ Public Class AudioPlayer
                     ' Entries read "file,times,fade". An unknown name gets Nothing from
                     ' StringDictionary and throws, and fewer than three fields also throws.
                     Dim a As String() = Me.bgmData(musicName).Split(New Char() {","c})
-                    Dim filePath As String = String.Concat(New String() {a(0).Trim()})
+                    Dim filePath As String = a(0).Trim()
                     Dim times As Integer = Integer.Parse(a(1).Trim())
                     Dim fade As Integer = Integer.Parse(a(2).Trim())
                     Me.bgm.Stop()

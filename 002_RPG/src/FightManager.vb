@@ -42,19 +42,19 @@ Public Class FightManager
     End Sub
 
     Public Sub Render(ByVal g As System.Drawing.Graphics) Implements IAdditionalRenderer.Render
-        g.DrawString("LP", smallFont, Brushes.LightCoral, CSng(8), CSng(7))
-        g.DrawString("TP", smallFont, Brushes.LightCoral, CSng(8), CSng(30))
-        g.DrawString("OP", smallFont, Brushes.LightCoral, CSng(120), CSng(15))
-        g.DrawString("DP", smallFont, Brushes.LightCoral, CSng(152), CSng(15))
-        g.DrawString("MV", smallFont, Brushes.LightCoral, CSng(184), CSng(15))
+        g.DrawString("LP", smallFont, Brushes.LightCoral, 8, 7)
+        g.DrawString("TP", smallFont, Brushes.LightCoral, 8, 30)
+        g.DrawString("OP", smallFont, Brushes.LightCoral, 120, 15)
+        g.DrawString("DP", smallFont, Brushes.LightCoral, 152, 15)
+        g.DrawString("MV", smallFont, Brushes.LightCoral, 184, 15)
 
-        g.DrawString(String.Format("{0} / {1}", Current.Hero.LP, Current.Hero.MaxLP), smallFont, Brushes.LightGreen, CSng(32), CSng(7))
-        g.DrawString(String.Format("{0} / {1}", Current.Hero.TP, Current.Hero.MaxTP), smallFont, Brushes.LightGreen, CSng(32), CSng(30))
-        g.DrawString(Current.Hero.OP.ToString(), smallFont, Brushes.LightGreen, CSng(120), CSng(30))
-        g.DrawString(Current.Hero.DP.ToString(), smallFont, Brushes.LightGreen, CSng(152), CSng(30))
-        g.DrawString(Current.Hero.MV.ToString(), smallFont, Brushes.LightGreen, CSng(184), CSng(30))
+        g.DrawString(String.Format("{0} / {1}", Current.Hero.LP, Current.Hero.MaxLP), smallFont, Brushes.LightGreen, 32, 7)
+        g.DrawString(String.Format("{0} / {1}", Current.Hero.TP, Current.Hero.MaxTP), smallFont, Brushes.LightGreen, 32, 30)
+        g.DrawString(Current.Hero.OP.ToString(), smallFont, Brushes.LightGreen, 120, 30)
+        g.DrawString(Current.Hero.DP.ToString(), smallFont, Brushes.LightGreen, 152, 30)
+        g.DrawString(Current.Hero.MV.ToString(), smallFont, Brushes.LightGreen, 184, 30)
 
-        g.DrawString(Me.FightInfo, mediumFont, Brushes.LightGreen, CSng(0), CSng(336))
+        g.DrawString(Me.FightInfo, mediumFont, Brushes.LightGreen, 0, 336)
 
         g.DrawLine(Pens.LightCoral, 0, 52, 216, 52)
         g.DrawLine(Pens.LightCoral, 216, 0, 216, 52)
@@ -62,7 +62,7 @@ Public Class FightManager
 
         Me.commandList.Render(g)
 
-        g.DrawString(Me.BigMsg, Current.Fight.largeFont, Brushes.SkyBlue, CSng(100), CSng(100))
+        g.DrawString(Me.BigMsg, Current.Fight.largeFont, Brushes.SkyBlue, 100, 100)
     End Sub
 
     Private won As Boolean = False
@@ -382,18 +382,18 @@ Public Class FightManager
                 ' box holds the four 20 px rows.
                 If Not Me.itemList.IsVisible Then
                     g.DrawRectangle(Pens.Red, New Rectangle(16, 72, 82, 82))
-                    g.FillRectangle(Brushes.DarkRed, New Rectangle(17, CInt(73 + 20 * Me.SelectedIndex), 80, 20))
+                    g.FillRectangle(Brushes.DarkRed, New Rectangle(17, 73 + 20 * Me.SelectedIndex, 80, 20))
                     Dim listFont As New Font("ＭＳ Ｐゴシック", 12)
                     For i As Integer = 0 To Me.listItems.Length - 1
-                        g.DrawString(Me.listItems(i), listFont, Brushes.White, CSng(17), CSng(73 + 20 * i))
+                        g.DrawString(Me.listItems(i), listFont, Brushes.White, 17, 73 + 20 * i)
                     Next
                     listFont.Dispose()
                 Else
                     g.DrawRectangle(Pens.Red, New Rectangle(16, 72, 82, 82))
-                    g.FillRectangle(Brushes.Gray, New Rectangle(17, CInt(73 + 20 * Me.SelectedIndex), 80, 20))
+                    g.FillRectangle(Brushes.Gray, New Rectangle(17, 73 + 20 * Me.SelectedIndex, 80, 20))
                     Dim grayFont As New Font("ＭＳ Ｐゴシック", 12)
                     For i As Integer = 0 To Me.listItems.Length - 1
-                        g.DrawString(Me.listItems(i), grayFont, Brushes.DarkGray, CSng(17), CSng(73 + 20 * i))
+                        g.DrawString(Me.listItems(i), grayFont, Brushes.DarkGray, 17, 73 + 20 * i)
                     Next
                     grayFont.Dispose()
                 End If
@@ -444,9 +444,9 @@ Public Class FightManager
                     Dim listFont As New Font("ＭＳ Ｐゴシック", 12)
                     ' Height follows the item count. Example: 3 items give a 62 px frame.
                     g.DrawRectangle(Pens.Red, New Rectangle(98, 72, 82, 20 * (Me.listItems.Length) + 2))
-                    g.FillRectangle(Brushes.DarkRed, New Rectangle(99, CInt(73 + 20 * Me.SelectedIndex), 80, 20))
+                    g.FillRectangle(Brushes.DarkRed, New Rectangle(99, 73 + 20 * Me.SelectedIndex, 80, 20))
                     For i As Integer = 0 To Me.listItems.Length - 1
-                        g.DrawString(Me.listItems(i), listFont, Brushes.White, CSng(99), CSng(73 + 20 * i))
+                        g.DrawString(Me.listItems(i), listFont, Brushes.White, 99, 73 + 20 * i)
                     Next
                     listFont.Dispose()
                 End If
@@ -474,7 +474,7 @@ Public Class FightManager
 
             ' Bar speed per pass grows with the enemy's MV and shrinks with the hero's. Example:
             ' both MV 10 give 0.2 per pass, so 100 is reached after 500 passes.
-            Dim aniMV As Double = CType(Current.Fight.Enemy.MV, Double) / Current.Hero.MV / 5
+            Dim aniMV As Double = Current.Fight.Enemy.MV / Current.Hero.MV / 5
             Dim cnt As Double = 0
             While Not hit
                 cnt += aniMV
@@ -540,7 +540,7 @@ Public Class FightManager
         Private Sub IAdditionalRenderer_Render(ByVal g As System.Drawing.Graphics) Implements IAdditionalRenderer.Render
             g.DrawRectangle(Pens.Gray, New Rectangle(208, 164, 204, 24))
             ' The inner width is 202 px, so power 100 fills it exactly and power 50 gives 101 px.
-            g.FillRectangle(Brushes.SkyBlue, New Rectangle(209, 165, CInt(power * 202) \ 100, 22))
+            g.FillRectangle(Brushes.SkyBlue, New Rectangle(209, 165, power * 202 \ 100, 22))
         End Sub
     End Class
 
@@ -701,7 +701,7 @@ Public Class FightManager
             Current.Renderer.AddRenderer(Me)
 
             ' Same bar speed rule as the normal attack.
-            Dim aniMV As Double = CType(Current.Fight.Enemy.MV, Double) / Current.Hero.MV / 5
+            Dim aniMV As Double = Current.Fight.Enemy.MV / Current.Hero.MV / 5
             Dim cnt As Double = 0
             While Not Me.hit
                 cnt += aniMV
@@ -749,7 +749,7 @@ Public Class FightManager
         'この際だから，Rendererに渡すようにしてしまえ。
         Private Sub IAdditionalRenderer_Render(ByVal g As System.Drawing.Graphics) Implements IAdditionalRenderer.Render
             g.DrawRectangle(Pens.Gray, New Rectangle(208, 164, 204, 24))
-            g.FillRectangle(Brushes.SkyBlue, New Rectangle(209, 165, CInt(power * 202) \ 100, 22))
+            g.FillRectangle(Brushes.SkyBlue, New Rectangle(209, 165, power * 202 \ 100, 22))
         End Sub
 
     End Class

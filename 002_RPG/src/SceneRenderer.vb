@@ -141,7 +141,7 @@ Public NotInheritable Class SceneRenderer
         Dim dest As Rectangle = New Rectangle(bounds.X, bounds.Y, 32, 32)
         Dim dw As Integer = bounds.Width Mod 32
         Dim dh As Integer = bounds.Height Mod 32
-        Dim x As Integer, y As Integer, w As Integer, h As Integer
+        Dim x As Integer, y As Integer
         Me.graphicsDev.BeginScene()
         For y = bounds.Top To bounds.Bottom - dh - 1 Step 32
             For x = bounds.Left To bounds.Right - dw - 1 Step 32

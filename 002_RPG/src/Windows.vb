@@ -36,7 +36,7 @@ Public Class Action
 
 	Public ReadOnly Property ParamCount() As Integer
 		Get
-			Return CType(Me._parameters.Length, Integer)
+			Return Me._parameters.Length
 		End Get
 	End Property
 
