@@ -70,10 +70,10 @@ Public Class AudioPlayer
             ' One "<Name>.wav" is loaded per SoundEffect name. GetNames is ordered by value,
             ' and Play indexes by value, so the enum values must run 0, 1, 2 and so on without
             ' gaps.
-            Dim a As String() = [Enum].GetNames(GetType(SoundEffect))
-            Me.sounds = New OneShotSound(a.Length - 1) {}
+            Dim effectNames As String() = [Enum].GetNames(GetType(SoundEffect))
+            Me.sounds = New OneShotSound(effectNames.Length - 1) {}
             For i As Integer = 0 To Me.sounds.Length - 1
-                Me.sounds(i) = audioDev.CreateOneShotSound(a(i) + ".wav")
+                Me.sounds(i) = audioDev.CreateOneShotSound(effectNames(i) + ".wav")
             Next
         End If
 
@@ -122,10 +122,10 @@ Public Class AudioPlayer
                 If Me._currentMusicName <> musicName Then
                     ' Entries read "file,times,fade". An unknown name gets Nothing from
                     ' StringDictionary and throws, and fewer than three fields also throws.
-                    Dim a As String() = Me.bgmData(musicName).Split(New Char() {","c})
-                    Dim filePath As String = a(0).Trim()
-                    Dim times As Integer = Integer.Parse(a(1).Trim())
-                    Dim fade As Integer = Integer.Parse(a(2).Trim())
+                    Dim fields As String() = Me.bgmData(musicName).Split(New Char() {","c})
+                    Dim filePath As String = fields(0).Trim()
+                    Dim times As Integer = Integer.Parse(fields(1).Trim())
+                    Dim fade As Integer = Integer.Parse(fields(2).Trim())
                     Me.bgm.Stop()
                     Me.bgm.Play(filePath, times, fade)
 

@@ -97,14 +97,14 @@ Public Class Boss
                         ' contain '='.
                         m = Regex.Match(line, "(.+)=(.+)")
                         If m.Success Then
-                            Dim [name] As String = m.Groups(1).Value.Trim
+                            Dim name As String = m.Groups(1).Value.Trim
                             Dim value As String = m.Groups(2).Value.Trim
 
                             With r
                                 ' Keys are case-insensitive and unknown keys are ignored.
                                 ' Later values overwrite earlier ones, while BEGINMSG and
                                 ' FINISHMSG lines accumulate in file order.
-                                Select Case [name].ToUpper
+                                Select Case name.ToUpper
                                     Case "LP"
                                         ' MaxLP must be set before LP, because the LP setter
                                         ' clamps to MaxLP.

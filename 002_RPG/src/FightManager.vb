@@ -86,9 +86,9 @@ Public Class FightManager
         ' True while it is the hero's turn. An attack, a finished technique or a failed escape
         ' hands over to the enemy. A technique or item that was not carried out lets the hero
         ' choose again.
-        Dim b As Boolean = True
+        Dim heroTurn As Boolean = True
         While True
-            If b Then
+            If heroTurn Then
                 Me.BigMsg = "コマンドを選択するのぢゃ！"
                 Me.FightInfo = ""
                 Me.commandList.Reset()
@@ -98,11 +98,11 @@ Public Class FightManager
                         With New NormalAttackManager
                             .DoMotion()
                         End With
-                        b = False
+                        heroTurn = False
                     Case HeroCommand.Tech
                         With New TechManager
                             .DoMotion()
-                            If .HasDone Then b = False
+                            If .HasDone Then heroTurn = False
                         End With
                     Case HeroCommand.Escape
                         With New EscapeManager
@@ -110,19 +110,19 @@ Public Class FightManager
                             ' A successful escape leaves the loop without setting won, so HeroWon
                             ' stays False.
                             If .Succeeded Then Exit While
-                            b = False
+                            heroTurn = False
                         End With
                     Case HeroCommand.Tool
                         With New ToolManager(Me.commandList.ItemListIndex)
                             .DoMotion()
-                            If .HasDone Then b = False
+                            If .HasDone Then heroTurn = False
                         End With
                 End Select
             Else
                 With New EnemyAttackManager
                     .DoMotion()
                 End With
-                b = True
+                heroTurn = True
             End If
 
             ' The hero's defeat is checked first, so if both sides are at 0 LP or below the game

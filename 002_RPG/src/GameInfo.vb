@@ -116,10 +116,10 @@ Public NotInheritable Class GameInfo
                     ' "AreaName=a=b" gives key "AreaName=a" and value "b". A line with nothing
                     ' after '=' does not match and is skipped, so a saved empty AreaName reads
                     ' back as the default "".
-                    Dim theMacth As Match = Regex.Match(theLine, "(.+)=(.+)")
-                    If theMacth.Success = True Then
-                        Dim theKey As String = theMacth.Groups(1).Value.Trim()
-                        Dim theValue As String = theMacth.Groups(2).Value.Trim()
+                    Dim theMatch As Match = Regex.Match(theLine, "(.+)=(.+)")
+                    If theMatch.Success = True Then
+                        Dim theKey As String = theMatch.Groups(1).Value.Trim()
+                        Dim theValue As String = theMatch.Groups(2).Value.Trim()
                         With data
                             ' Keys are matched without regard to case, and unknown keys are
                             ' ignored. Integer.Parse throws on a non-numeric value, and the

@@ -7,7 +7,7 @@ Public Class Guard
         MyBase.CopyTo(dest)
         With DirectCast(dest, Guard)
             ' Both fields are plain integers copied as is.
-            ._deffensePoint = Me._deffensePoint
+            ._defensePoint = Me._defensePoint
             ._weight = Me._weight
         End With
     End Sub
@@ -18,13 +18,13 @@ Public Class Guard
         Return ret
     End Function
 
-    Private _deffensePoint As Integer = 0
+    Private _defensePoint As Integer = 0
     Public Property DP() As Integer
         Get
-            Return _deffensePoint
+            Return _defensePoint
         End Get
         Set(ByVal Value As Integer)
-            _deffensePoint = Value
+            _defensePoint = Value
         End Set
     End Property
 
@@ -80,7 +80,7 @@ Public Class Guard
                                 If .LoadData(key, value) = False Then
                                     Select Case key.ToUpper()
                                         Case "DP"
-                                            ._deffensePoint = Integer.Parse(value)
+                                            ._defensePoint = Integer.Parse(value)
                                         Case "WEIGHT"
                                             ._weight = Integer.Parse(value)
                                     End Select

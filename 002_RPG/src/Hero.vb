@@ -259,10 +259,10 @@ Public Class Hero
                 If theLine.StartsWith("#") = True Then
                     '是註解就不處理
                 Else
-                    Dim theMacth As Match = Regex.Match(theLine, "(.+)=(.+)")
-                    If theMacth.Success = True Then
-                        Dim theKey As String = theMacth.Groups(1).Value.Trim()
-                        Dim theValue As String = theMacth.Groups(2).Value.Trim()
+                    Dim theMatch As Match = Regex.Match(theLine, "(.+)=(.+)")
+                    If theMatch.Success = True Then
+                        Dim theKey As String = theMatch.Groups(1).Value.Trim()
+                        Dim theValue As String = theMatch.Groups(2).Value.Trim()
                         With data
                             Select Case theKey.ToUpper()
                                 Case "NAME" : ._name = theValue

@@ -201,13 +201,13 @@ Public NotInheritable Class SceneRenderer
             ' 背景描画
             Dim screen As Rectangle = New Rectangle(Point.Empty, Me.workBuffer.GetSize())
             Dim backs() As Area.AreaData = Instances.Current.CurrentArea.GetData()
-            For Each backc As Area.AreaData In backs
-                Dim bounds As Rectangle = backc.Bounds
+            For Each chip As Area.AreaData In backs
+                Dim bounds As Rectangle = chip.Bounds
                 ' The world point (Hero.X, Hero.Y + 16) lands on the screen centre (320, 240). A
                 ' hero at (100, 50) shifts everything by (220, 174).
                 bounds.Offset(0 - Instances.Current.Hero.Bounds.X + (screen.Width \ 2), 0 - (Instances.Current.Hero.Bounds.Y + 16) + (screen.Height \ 2))
                 ' The texture holds 16 chips per row, so chip 37 is read from (160, 64).
-                Me.TileBlt(New Rectangle((backc.ChipNumber Mod 16) * 32, (backc.ChipNumber \ 16) * 32, 32, 32), bounds)
+                Me.TileBlt(New Rectangle((chip.ChipNumber Mod 16) * 32, (chip.ChipNumber \ 16) * 32, 32, 32), bounds)
             Next
 
             ' アクター描画
@@ -542,11 +542,11 @@ Public NotInheritable Class SceneRenderer
         Me.allowRefreshing = False
         Me.Render()
         Dim fnt As Font = New Font("ＭＳ Ｐゴシック", emSize, FontStyle.Bold)
-        Dim gray As SolidBrush = New SolidBrush(textColor)
+        Dim brush As SolidBrush = New SolidBrush(textColor)
         Dim g As Graphics = Me.workBuffer.GetGraphics()
-        g.DrawString(text, fnt, gray, location)
+        g.DrawString(text, fnt, brush, location)
         Me.workBuffer.ReleaseGraphics(g)
-        gray.Dispose()
+        brush.Dispose()
         fnt.Dispose()
         Me.FlipToBackBuffer()
         Me.FlipToScreen()

@@ -109,8 +109,8 @@ Partial Public Class Status
                With Graphics.FromImage(map)
                   .Clear(Color.Black)
 
-                  For Each cip As Area.AreaData In Instances.Current.CurrentArea.GetData()
-                     Dim bounds As Rectangle = cip.Bounds
+                  For Each chip As Area.AreaData In Instances.Current.CurrentArea.GetData()
+                     Dim bounds As Rectangle = chip.Bounds
 
                      ' Bounds shrink by the same factor, e.g. (64, 96, 32, 32) becomes (2, 3, 1,
                      ' 1).
@@ -120,7 +120,7 @@ Partial Public Class Status
                      bounds.Width \= 32
                      bounds.Height \= 32
 
-                     If cip.ChipNumber < 128 Then
+                     If chip.ChipNumber < 128 Then
                         .FillRectangle(Brushes.DarkGray, bounds)
                      Else
                         .FillRectangle(Brushes.White, bounds)
