@@ -345,7 +345,7 @@ Public Class Area
         DirectCast(maze.actors(1), Actor).Bounds = AreaCoordToWorldCoord(New Point(sx, sy))
         DirectCast(maze.actors(2), Actor).Bounds = New Rectangle( _
          DirectCast(newData(newData.Count - 2), AreaData).Bounds.Location, _
-         New Size(32, 32))
+         New Size(ChipWidth, ChipHeight))
 
         ' Going down starts at the path start; otherwise the player starts at the path end.
         If down Then

@@ -40,7 +40,7 @@ Public Class Enemy
     Public Overridable Function GetSkinBounds() As Rectangle
         ' The enemy sheet has 64x64 cells starting at (64, 256), four per row. For example,
         ' kind 5 gives (128, 320, 64, 64).
-        Return New Rectangle(&H40 + &H40 * (kind Mod 4), &H100 + &H40 * (kind \ 4), &H40, &H40)
+        Return New Rectangle(64 + 64 * (kind Mod 4), 256 + 64 * (kind \ 4), 64, 64)
     End Function
 
     ''' <summary>

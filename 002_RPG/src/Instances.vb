@@ -120,7 +120,7 @@ Public NotInheritable Class Instances
         ' Positions are in pixels and tiles are 32 pixels, so only tile-aligned positions
         ' count as a finished step. For example, (64, 96) counts but (70, 96) is mid-step and
         ' is skipped.
-        If e.CurrentBounds.X Mod 32 = 0 AndAlso e.CurrentBounds.Y Mod 32 = 0 Then
+        If e.CurrentBounds.X Mod Area.ChipWidth = 0 AndAlso e.CurrentBounds.Y Mod Area.ChipHeight = 0 Then
             '位置がちょうど枠内なら
             If Form IsNot Nothing Then
             End If
@@ -474,10 +474,10 @@ Public NotInheritable Class Instances
                         Dim theActor As Actor = CurrentArea.GetActor(Me.Hero, region)
                         If theActor Is Nothing OrElse Not theActor.Interrupt(Action.Interrupting.Contact, Nothing) Then
                             Select Case .Direction
-                                Case Direction.Right : region.Offset(32, 0)
-                                Case Direction.Left : region.Offset(-32, 0)
-                                Case Direction.Down : region.Offset(0, 32)
-                                Case Direction.Up : region.Offset(0, -32)
+                                Case Direction.Right : region.Offset(Area.ChipWidth, 0)
+                                Case Direction.Left : region.Offset(-Area.ChipWidth, 0)
+                                Case Direction.Down : region.Offset(0, Area.ChipHeight)
+                                Case Direction.Up : region.Offset(0, -Area.ChipHeight)
                             End Select
                             theActor = CurrentArea.GetActor(Me.Hero, region)
                             If theActor IsNot Nothing Then theActor.Interrupt(Action.Interrupting.Contact, Nothing)

@@ -105,7 +105,7 @@ Partial Public Class Status
             ' The map is built once per form from the current area; later uses only repaint it.
             If map Is Nothing Then
                ' One map pixel stands for 32 area units, e.g. a 640x480 area gives a 20x15 bitmap.
-               map = New Bitmap(areaSize.Width \ 32, areaSize.Height \ 32)
+               map = New Bitmap(areaSize.Width \ Area.ChipWidth, areaSize.Height \ Area.ChipHeight)
                With Graphics.FromImage(map)
                   .Clear(Color.Black)
 
@@ -114,11 +114,11 @@ Partial Public Class Status
 
                      ' Bounds shrink by the same factor, e.g. (64, 96, 32, 32) becomes (2, 3, 1,
                      ' 1).
-                     bounds.X \= 32
-                     bounds.Y \= 32
+                     bounds.X \= Area.ChipWidth
+                     bounds.Y \= Area.ChipHeight
 
-                     bounds.Width \= 32
-                     bounds.Height \= 32
+                     bounds.Width \= Area.ChipWidth
+                     bounds.Height \= Area.ChipHeight
 
                      If chip.ChipNumber < 128 Then
                         .FillRectangle(Brushes.DarkGray, bounds)
@@ -131,11 +131,11 @@ Partial Public Class Status
                   For Each act As Actor In Instances.Current.CurrentArea.GetActors()
                      Dim bounds As Rectangle = act.Bounds
 
-                     bounds.X \= 32
-                     bounds.Y \= 32
+                     bounds.X \= Area.ChipWidth
+                     bounds.Y \= Area.ChipHeight
 
-                     bounds.Width \= 32
-                     bounds.Height \= 32
+                     bounds.Width \= Area.ChipWidth
+                     bounds.Height \= Area.ChipHeight
 
                      ' Grows each actor by one pixel on every side, e.g. (2, 2, 1, 1) becomes (1,
                      ' 1, 3, 3).

@@ -420,7 +420,7 @@ Public NotInheritable Class ActionRunner
 				If Me.CurrentState.Counter = 0 Then
 					Dim rect As System.Drawing.Rectangle
 					rect = Me.theActor.Bounds
-					rect.Offset(32, 0)
+					rect.Offset(Area.ChipWidth, 0)
 					If Instances.Current.CurrentArea.Contains(rect) Then
 						Dim other As RPG.Actor = Nothing
 						If Instances.Current.CurrentArea.IsPassable(rect, other) Then
@@ -455,7 +455,7 @@ Public NotInheritable Class ActionRunner
 				If Me.CurrentState.Counter = 0 Then
 					Dim rect As System.Drawing.Rectangle
 					rect = Me.theActor.Bounds
-					rect.Offset(-32, 0)
+					rect.Offset(-Area.ChipWidth, 0)
 					If Instances.Current.CurrentArea.Contains(rect) Then
 						Dim other As RPG.Actor = Nothing
 						If Instances.Current.CurrentArea.IsPassable(rect, other) Then
@@ -486,7 +486,7 @@ Public NotInheritable Class ActionRunner
 				If Me.CurrentState.Counter = 0 Then
 					Dim rect As System.Drawing.Rectangle
 					rect = Me.theActor.Bounds
-					rect.Offset(0, 32)
+					rect.Offset(0, Area.ChipHeight)
 					If Instances.Current.CurrentArea.Contains(rect) Then
 						Dim other As RPG.Actor = Nothing
 						If Instances.Current.CurrentArea.IsPassable(rect, other) Then
@@ -517,7 +517,7 @@ Public NotInheritable Class ActionRunner
 				If Me.CurrentState.Counter = 0 Then
 					Dim rect As System.Drawing.Rectangle
 					rect = Me.theActor.Bounds
-					rect.Offset(0, -32)
+					rect.Offset(0, -Area.ChipHeight)
 					If Instances.Current.CurrentArea.Contains(rect) Then
 						Dim other As RPG.Actor = Nothing
 						If Instances.Current.CurrentArea.IsPassable(rect, other) Then
